@@ -1,0 +1,6 @@
+''' <summary>
+''' 設定ウィンドウの「このアプリについて」に表示するパネル。
+''' </summary>
+Public NotInheritable Class AboutControl
+    Inherits UserControl
+End Class
