@@ -322,7 +322,7 @@ Public NotInheritable Class MainPage
                 Dim myImageArg As Image = New Image
 
                 Dim bmp As BitmapImage = New BitmapImage
-                Await bmp.SetSourceAsync(Await myPictureFiles(0).OpenReadAsync)
+                Await bmp.SetSourceAsync(Await myPictureFiles(myPictureFiles.Count - 1).OpenReadAsync)
                 myImageArg.Source = bmp
 
                 Dim myStackPanel = New StackPanel()
