@@ -26,7 +26,11 @@ Public Class AppTests
 
     ''' <summary>The last screen that the run printed, with what followed it.</summary>
     Private Function LastScreen(ParamArray commands As String()) As String
-        Dim text = vbLf & Run(commands)
+        Return LastScreenOf(Run(commands))
+    End Function
+
+    Private Shared Function LastScreenOf(output As String) As String
+        Dim text = vbLf & output
         Return text.Substring(text.LastIndexOf(vbLf & vbLf))
     End Function
 
@@ -91,7 +95,7 @@ Public Class AppTests
         Dim output = Run("tap shutterButton", "tap 11")
         Assert.Contains("dialog: 削除しました。", output)
         Assert.Empty(Photos())
-        Assert.DoesNotContain("Image", LastScreen("tap shutterButton", "tap 11"))
+        Assert.DoesNotContain("Image", LastScreenOf(output))
 
         AddPhoto(OldPhoto)
         Dim screen = LastScreen("tap shutterButton", "tap 11")
@@ -122,7 +126,7 @@ Public Class AppTests
         Dim output = Run("tap ichiranButton", "tap 15")
         Assert.Contains("dialog: 削除しました。", output)
         Assert.Equal({"20210101000000.jpg"}, Photos())
-        Dim screen = vbLf & output.Substring(output.LastIndexOf(vbLf & vbLf))
+        Dim screen = LastScreenOf(output)
         Assert.DoesNotContain(OldPhoto, screen)
         Assert.Contains("TextBlock ""20210101000000.jpg""", screen)
     End Sub
