@@ -86,6 +86,8 @@ Public NotInheritable Class DataIchiranShowPage
                     ' filesInfo is the list captured by this DataShow call; after a delete the
                     ' whole grid is rebuilt, so new buttons carry indexes into a new listing.
                     Dim fileIndex As Integer = CInt(DirectCast(delSender, Button).Tag)
+                    ' No other tap lands until the refresh has rebuilt the grid.
+                    GridView1.IsEnabled = False
                     Await filesInfo(fileIndex).DeleteAsync()
 
                     Dim mDialog As New MessageDialog("削除しました。")
@@ -99,5 +101,6 @@ Public NotInheritable Class DataIchiranShowPage
             GridView1.Items.Add(myStackPanel)
             Num = Num + 1
         Next
+        GridView1.IsEnabled = True
     End Sub
 End Class

@@ -107,8 +107,8 @@ Public NotInheritable Class MainPage
             ' is used in shutterButton_Click and DataReload and must stay in step.
             myPictureFolder = Await KnownFolders.PicturesLibrary.CreateFolderAsync("PhotoAlbum", CreationCollisionOption.OpenIfExists)
             ' This local list shadows the myPictureFiles field, so the field is filled only by
-            ' DataReload, and the delete handlers index whatever list the latest reload left
-            ' there.
+            ' DataReload, and the shutter card's delete handler indexes whatever list the latest
+            ' reload left there.
             Dim myPictureFiles As IReadOnlyList(Of StorageFile)
             myPictureFiles = Await myPictureFolder.GetFilesAsync
 
@@ -277,8 +277,8 @@ Public NotInheritable Class MainPage
         myPictureFolder = Await KnownFolders.PicturesLibrary.CreateFolderAsync("PhotoAlbum", CreationCollisionOption.OpenIfExists)
 
         Try
-            ' Delete handlers read this field when clicked, not when created, so a button's
-            ' Tag is looked up against the most recent listing.
+            ' The shutter card's delete handler reads this field when clicked, not when
+            ' created, so its Tag is looked up against the most recent listing.
             myPictureFiles = Await myPictureFolder.GetFilesAsync
 
             Dim i As Int32 = myPictureFiles.Count - 1
@@ -320,6 +320,7 @@ Public NotInheritable Class MainPage
             ' longer -1) and a shot has just been taken.
             If cameraNo <> -1 AndAlso flag = True Then
                 Dim myImageArg As Image = New Image
+                Dim myFreshFile As IStorageFile = myPictureFiles(myPictureFiles.Count - 1)
 
                 Dim bmp As BitmapImage = New BitmapImage
                 Await bmp.SetSourceAsync(Await myPictureFiles(myPictureFiles.Count - 1).OpenReadAsync)
@@ -350,7 +351,13 @@ Public NotInheritable Class MainPage
                                                    ichiranButton.IsEnabled = True
                                                End If
 
-                                               Await myPictureFiles(myDeleteIndex).DeleteAsync
+                                               ' The card deletes its own file, which a tap before
+                                               ' or on the list page may already have removed.
+                                               Try
+                                                   Await myFreshFile.DeleteAsync
+                                               Catch ex As IO.FileNotFoundException
+                                                   Exit Sub
+                                               End Try
 
                                                Dim myDeleteDialog As New MessageDialog("削除しました。")
                                                Await myDeleteDialog.ShowAsync

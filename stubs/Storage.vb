@@ -39,6 +39,7 @@ Namespace Windows.Storage
         End Function
 
         Public Function DeleteAsync() As Task Implements IStorageFile.DeleteAsync
+            If Not IO.File.Exists(Path) Then Throw New IO.FileNotFoundException("no file " & Path, Path)
             IO.File.Delete(Path)
             Return Task.CompletedTask
         End Function

@@ -97,8 +97,9 @@ Public Class AppTests
         Assert.Empty(Photos())
         Assert.DoesNotContain("Image", LastScreenOf(output))
 
+        ' A second tap on the same card finds its file gone and deletes nothing more.
         AddPhoto(OldPhoto)
-        Dim screen = LastScreen("tap shutterButton", "tap 11")
+        Dim screen = LastScreen("tap shutterButton", "tap 11", "tap 11")
         Assert.Equal({OldPhoto}, Photos())
         Assert.Contains("Image", screen)
     End Sub
