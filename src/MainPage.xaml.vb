@@ -323,7 +323,7 @@ Public NotInheritable Class MainPage
                 Dim myFreshFile As IStorageFile = myPictureFiles(myPictureFiles.Count - 1)
 
                 Dim bmp As BitmapImage = New BitmapImage
-                Await bmp.SetSourceAsync(Await myPictureFiles(myPictureFiles.Count - 1).OpenReadAsync)
+                Await bmp.SetSourceAsync(Await myFreshFile.OpenReadAsync)
                 myImageArg.Source = bmp
 
                 Dim myStackPanel = New StackPanel()
