@@ -30,7 +30,7 @@ Public NotInheritable Class App
         ' first-launch path below.
         Dim rootFrame As Frame = DirectCast(Window.Current.Content, Frame)
 
-        SettinsgLoad()
+        SettingsLoad()
 
 
         ' ウィンドウに既にコンテンツが表示されている場合は、アプリケーションの初期化を繰り返さずに、
@@ -75,7 +75,7 @@ Public NotInheritable Class App
         deferral.Complete()
     End Sub
 
-    Public Sub SettinsgLoad()
+    Public Sub SettingsLoad()
         Dim mySettingsPane As SettingsPane = SettingsPane.GetForCurrentView
 
         ' SettingsPane.CommandsRequestedのイベントハンドラを登録します
