@@ -12,7 +12,7 @@ Public NotInheritable Class DataIchiranShowPage
     Inherits Page
 
     ' MainPage の写真フォルダーと同じ名前にしておくこと。
-    Private Const SubFoldeName As String = "PhotoAlbum"
+    Private Const SubFolderName As String = "PhotoAlbum"
 
     Protected Overrides Sub OnNavigatedTo(ByVal e As Windows.UI.Xaml.Navigation.NavigationEventArgs)
         DataShow()
@@ -27,9 +27,7 @@ Public NotInheritable Class DataIchiranShowPage
 
         Dim myPicturesFolder As StorageFolder = KnownFolders.PicturesLibrary
         ' GetFolderAsync throws if the subfolder does not exist, and nothing here catches it.
-        Dim myPhotocatchFolder As StorageFolder = Await myPicturesFolder.GetFolderAsync(SubFoldeName)
-        Dim originalFile As IStorageFile
-        Dim fileName As String
+        Dim myPhotocatchFolder As StorageFolder = Await myPicturesFolder.GetFolderAsync(SubFolderName)
 
         filesInfo = Await myPhotocatchFolder.GetFilesAsync
         ' Cleared first so a refresh after deletion rebuilds the list instead of appending to
@@ -40,12 +38,9 @@ Public NotInheritable Class DataIchiranShowPage
             Dim myImage As New Image
             Dim myBitmapImage As New BitmapImage
 
-            originalFile = singleFile
-            fileName = originalFile.Name
             Dim myStackPanel As New StackPanel
             ' Every file in the folder is opened and handed to the bitmap, whatever its type.
-            Dim tempImage As IRandomAccessStreamWithContentType = Await originalFile.OpenReadAsync
-            myBitmapImage.SetSource(tempImage)
+            myBitmapImage.SetSource(Await singleFile.OpenReadAsync)
 
             myImage.Width = 100
             myImage.Height = 100
@@ -53,7 +48,7 @@ Public NotInheritable Class DataIchiranShowPage
             myStackPanel.Children.Add(myImage)
 
             Dim myTextBox As New TextBlock
-            myTextBox.Text = fileName
+            myTextBox.Text = singleFile.Name
             myStackPanel.Children.Add(myTextBox)
 
             Dim myButtonShow As New Button
@@ -76,10 +71,10 @@ Public NotInheritable Class DataIchiranShowPage
             myButtonDelete.Width = 50
             myButtonDelete.Height = 20
             myButtonDelete.Margin = thickness
-            Dim myButtonDeliteText As New TextBlock
-            myButtonDeliteText.Text = "delete"
+            Dim myButtonDeleteText As New TextBlock
+            myButtonDeleteText.Text = "delete"
 
-            myButtonDelete.Content = myButtonDeliteText
+            myButtonDelete.Content = myButtonDeleteText
             myButtonDelete.Tag = Num
             AddHandler myButtonDelete.Click,
                 Async Sub(delSender As Object, delArgs As RoutedEventArgs)
