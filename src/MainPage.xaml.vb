@@ -31,11 +31,11 @@ Public NotInheritable Class MainPage
     Dim saveBmp As BitmapImage
     Private myLatitude As String
     Private myLongitude As String
-    Dim no As Integer = 0     'Cancas Z-Index
+    Dim canvasZIndex As Integer = 0     'Canvas Z-Index
     Dim myCamera As DeviceInformationCollection
     Dim mySetting As SettingsPane
     Dim saveImageFileName As String
-    Dim flag As Boolean = False
+    Dim freshShot As Boolean = False
     Dim cameraNo As Integer = -1
 
 
@@ -221,7 +221,7 @@ Public NotInheritable Class MainPage
                                                        pictureTransform.Rotation += myArgs.Delta.Rotation
 
                                                        'Z-Index
-                                                       myStackPanel.SetValue(Canvas.ZIndexProperty, no)
+                                                       myStackPanel.SetValue(Canvas.ZIndexProperty, canvasZIndex)
                                                    End Sub
 
         Dim bmp As BitmapImage = New BitmapImage
@@ -259,16 +259,16 @@ Public NotInheritable Class MainPage
 
         PhotoArea.Children.Add(myStackPanel)
 
-        ' flag asks DataReload to add exactly one card for this shot; DataReload sets it back
+        ' freshShot asks DataReload to add exactly one card for this shot; DataReload sets it back
         ' to False after adding it.
-        flag = True
+        freshShot = True
         DataReload()
 
     End Sub
 
 
     ''' <summary>
-    ''' Re-reads the photo folder into the field, adds the card for a fresh shot when flag is
+    ''' Re-reads the photo folder into the field, adds the card for a fresh shot when freshShot is
     ''' set, and clears the canvas if the folder is empty.
     ''' </summary>
     Private Async Sub DataReload()
@@ -281,8 +281,7 @@ Public NotInheritable Class MainPage
             ' created, so its Tag is looked up against the most recent listing.
             myPictureFiles = Await myPictureFolder.GetFilesAsync
 
-            Dim i As Int32 = myPictureFiles.Count - 1
-            Dim counter As Int32 = i
+            Dim counter As Int32 = myPictureFiles.Count - 1
             For Each sFile As IStorageFile In myPictureFiles
 
                 Dim myPanel As New StackPanel
@@ -306,7 +305,7 @@ Public NotInheritable Class MainPage
                                                           pictureTransform.Rotation += myArgs.Delta.Rotation
 
                                                           'Z-Index
-                                                          myPanel.SetValue(Canvas.ZIndexProperty, no)
+                                                          myPanel.SetValue(Canvas.ZIndexProperty, canvasZIndex)
                                                       End Sub
 
                 Dim mImage As New Image
@@ -318,7 +317,7 @@ Public NotInheritable Class MainPage
 
             ' The extra card is added only after a camera has been selected (cameraNo is no
             ' longer -1) and a shot has just been taken.
-            If cameraNo <> -1 AndAlso flag = True Then
+            If cameraNo <> -1 AndAlso freshShot = True Then
                 Dim myImageArg As Image = New Image
                 Dim myFreshFile As IStorageFile = myPictureFiles(myPictureFiles.Count - 1)
 
@@ -373,7 +372,7 @@ Public NotInheritable Class MainPage
 
                 PhotoArea.Children.Add(myStackPanel)
 
-                flag = False
+                freshShot = False
             End If
 
             ' counter starts at Count - 1 and drops by one per file, so it still equals Count
