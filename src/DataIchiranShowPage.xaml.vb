@@ -1,5 +1,4 @@
 Imports Windows.Storage
-Imports Windows.Storage.Streams
 Imports Windows.UI.Popups
 Imports Windows.UI.Xaml
 Imports Windows.UI.Xaml.Controls
